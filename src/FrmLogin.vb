@@ -22,6 +22,8 @@ Public Class FrmLogin
                     dbLocal = strline.Substring(6)
                 ElseIf strline.Substring(0, 4) = "TIPO" Then
                     dbtipo = strline.Substring(5)
+                ElseIf strline.Substring(0, 4) = "URLW" Then
+                    enderecows = strline.Substring(6)
                 End If
                 strline = sr.ReadLine
 

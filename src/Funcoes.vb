@@ -65,6 +65,7 @@ Module Funcoes
         WResp = req.GetResponse()
         Dim loSr As New IO.StreamReader(WResp.GetResponseStream())
         postData = loSr.ReadToEnd()
+        loSr.Close()
 
         Return GeraVersaoClientes(postData, Versao, DataVersao)
 
@@ -358,6 +359,7 @@ Module Funcoes
         WResp = req.GetResponse()
         Dim loSr As New IO.StreamReader(WResp.GetResponseStream())
         postData = loSr.ReadToEnd()
+        loSr.Close()
         Return GeraVersaoProdutos(postData, Versao, DataVersao)
     End Function
     Public Function GeraProdutos(conFB As String, Dataversao As String, CargaCompleta As Boolean, Empresa As EmpresaClass, enderecows As String) As String
