@@ -111,12 +111,8 @@ Public Module WsMobile
     Sub Junta(empresa As String, recebido As JObject, tabela As String, chave As String, versao As String)
         Dim arquivo As String = Path.Combine(empresa, tabela & ".json")
         Dim linhas As New Dictionary(Of String, JToken)
-        If File.Exists(arquivo) Then
-            For Each l As JToken In JArray.Parse(File.ReadAllText(arquivo))
-                linhas(CStr(CType(l, JObject).GetValue(chave, StringComparison.OrdinalIgnoreCase))) = l
-            Next
-        End If
-        For Each l As JToken In recebido(tabela)
+        Dim guardados As JToken = If(File.Exists(arquivo), JArray.Parse(File.ReadAllText(arquivo)), New JArray)
+        For Each l As JToken In guardados.Concat(recebido(tabela))
             linhas(CStr(CType(l, JObject).GetValue(chave, StringComparison.OrdinalIgnoreCase))) = l
         Next
         File.WriteAllText(arquivo, New JArray(linhas.Values).ToString())

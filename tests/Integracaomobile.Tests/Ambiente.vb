@@ -68,14 +68,13 @@ Module Ambiente
     End Function
 
     ''' <summary>The login window as the program opens it, with user and password typed and Acessar pressed.</summary>
-    Function Entra(usuario As String, senha As String) As FrmLogin
+    Sub Entra(usuario As String, senha As String)
         Dim login As FrmLogin = MyProject.Forms.FrmLogin
         login.Show()
         login.txtUsuario.Text = usuario
         login.txtsenha.Text = senha
         login.cmdAcessar.PerformClick()
-        Return login
-    End Function
+    End Sub
 
     ''' <summary>Rows the stand-in service keeps for company 1 under a table name, or Nothing.</summary>
     Function Recebidos(tabela As String) As JArray
