@@ -7,8 +7,10 @@ Public Class FrmLogin
     Dim dbhost As String
     Dim dbLocal As String
     Dim dbtipo As String
+    Dim dbusuario As String
+    Dim dbsenha As String
     Dim conFB As String
-    Dim enderecows As String = "http://mobile-ws.example/ws/mobile/"
+    Dim enderecows As String = "https://mobile-ws.example/ws/mobile/"
     Dim Empresa As New EmpresaClass
     Private Sub FrmLogin_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim inifile As String = Application.StartupPath & "\McBancoFB.ini"
@@ -16,26 +18,31 @@ Public Class FrmLogin
             Dim sr As New StreamReader(inifile)
             Dim strline As String = sr.ReadLine
             Do While strline <> Nothing
-                If strline.Substring(0, 4) = "HOST" Then
+                If strline.StartsWith("HOST") Then
                     dbhost = strline.Substring(5)
-                ElseIf strline.Substring(0, 4) = "LOCA" Then
+                ElseIf strline.StartsWith("LOCA") Then
                     dbLocal = strline.Substring(6)
-                ElseIf strline.Substring(0, 4) = "TIPO" Then
+                ElseIf strline.StartsWith("TIPO") Then
                     dbtipo = strline.Substring(5)
-                ElseIf strline.Substring(0, 4) = "URLW" Then
+                ElseIf strline.StartsWith("URLW") Then
                     enderecows = strline.Substring(6)
+                ElseIf strline.StartsWith("USUARIO") Then
+                    dbusuario = strline.Substring(8)
+                ElseIf strline.StartsWith("SENHA") Then
+                    dbsenha = strline.Substring(6)
                 End If
                 strline = sr.ReadLine
 
             Loop
             sr.Close()
             If dbtipo = "LOCAL" Then
-                conFB = "User=SYSDBA;Password=masterkey;Database=" & dbLocal & ";DataSource=localhost;Port=3050;Dialect=3;"
+                conFB = "User=" & dbusuario & ";Password=" & dbsenha & ";Database=" & dbLocal & ";DataSource=localhost;Port=3050;Dialect=3;"
             Else
-                conFB = "User=SYSDBA;Password=masterkey;Database=" & dbLocal & ";DataSource=" & dbhost & ";Port=3050;Dialect=3;"
+                conFB = "User=" & dbusuario & ";Password=" & dbsenha & ";Database=" & dbLocal & ";DataSource=" & dbhost & ";Port=3050;Dialect=3;"
             End If
         Else
             MessageBox.Show("Nao foi localizado o arquivo de configuração de base de dados", "ABC Integração", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Exit Sub
         End If
         VerificaBanco()
         'Carrega banco de dados
@@ -59,6 +66,7 @@ Public Class FrmLogin
         Catch ex As Exception
 
         End Try
+        cn.Close()
        
     End Sub
     Sub VerificaBanco()
@@ -141,8 +149,8 @@ Public Class FrmLogin
         Dim _httpResponse As System.Net.WebResponse
 
         _httpRequest = System.Net.WebRequest.CreateHttp(enderecows)
-        Dim str As String = "usuario=" & Empresa.Usuario
-        str = str & "&senha=" & Empresa.Senha
+        Dim str As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        str = str & "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         str = str & "&funcao=consulta_usuario"
         _httpRequest = System.Net.WebRequest.CreateHttp(enderecows)
         _httpRequest.Method = "POST"
@@ -156,6 +164,7 @@ Public Class FrmLogin
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "ABC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Sub
         End Try
 
         Try
@@ -187,6 +196,7 @@ Public Class FrmLogin
                 cmd_local.Parameters.AddWithValue("@SENHA", usuario.se)
                 cmd_local.Parameters.AddWithValue("@TP_USUARIO", usuario.tpu)
                 cmd_local.ExecuteNonQuery()
+                cn_local.Close()
                 FrmPrincipal.conFB = conFB
                 FrmPrincipal.Empresa = Empresa
                 FrmPrincipal.Show()

@@ -31,13 +31,13 @@ Public Class FrmPrincipal
     ''' selects the server action, and a JSON payload built from the local database.
     ''' </summary>
     Private Function CadastraCondicoes()
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         post_Data += "&funcao=" & "cadastra_formas_pagamento"
-        ' The JSON is appended as it is, with no URL encoding, so the server receives it exactly
-        ' as geraCondicoes returns it.
-        post_Data += "&json=" & Funcoes.geraCondicoes(conFB, Empresa.Codigo)
+        ' Every value is URL-encoded, so the server decodes the JSON exactly as geraCondicoes
+        ' returns it.
+        post_Data += "&json=" & System.Net.WebUtility.UrlEncode(Funcoes.geraCondicoes(conFB, Empresa.Codigo))
         Dim post_Stream As Byte() = Encoding.UTF8.GetBytes(post_Data)
         Dim post_Request As System.Net.HttpWebRequest
         Dim post_Response As System.Net.WebResponse
@@ -55,6 +55,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         Dim post_respStream As IO.StreamReader = New IO.StreamReader(post_Response.GetResponseStream)
@@ -66,11 +67,11 @@ Public Class FrmPrincipal
         Return "ok"
     End Function
     Private Function CadastraDuplicatas()
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         post_Data += "&funcao=" & "cadastra_duplicatas"
-        post_Data += "&json=" & Funcoes.geraDuplicatas(conFB, Empresa.Codigo)
+        post_Data += "&json=" & System.Net.WebUtility.UrlEncode(Funcoes.geraDuplicatas(conFB, Empresa.Codigo))
         Dim post_Stream As Byte() = Encoding.UTF8.GetBytes(post_Data)
         Dim post_Request As System.Net.HttpWebRequest
         Dim post_Response As System.Net.WebResponse
@@ -85,6 +86,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         Dim post_respStream As IO.StreamReader = New IO.StreamReader(post_Response.GetResponseStream)
@@ -93,11 +95,11 @@ Public Class FrmPrincipal
         Return "ok"
     End Function
     Private Function CadastraRotas()
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         post_Data += "&funcao=" & "cadastra_rotas"
-        post_Data += "&json=" & Funcoes.geraRotas(conFB, Empresa.Codigo)
+        post_Data += "&json=" & System.Net.WebUtility.UrlEncode(Funcoes.geraRotas(conFB, Empresa.Codigo))
         Dim post_Stream As Byte() = Encoding.UTF8.GetBytes(post_Data)
         Dim post_Request As System.Net.HttpWebRequest
         Dim post_Response As System.Net.WebResponse
@@ -112,6 +114,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         Dim post_respStream As IO.StreamReader = New IO.StreamReader(post_Response.GetResponseStream)
@@ -124,11 +127,11 @@ Public Class FrmPrincipal
     ''' the user, but the sync still goes on.
     ''' </summary>
     Private Function CadastraVendedores()
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         post_Data += "&funcao=" & "cadastra_vendedor"
-        post_Data += "&json=" & Funcoes.geraVendedores(conFB, Empresa.Codigo)
+        post_Data += "&json=" & System.Net.WebUtility.UrlEncode(Funcoes.geraVendedores(conFB, Empresa.Codigo))
         Dim post_Stream As Byte() = Encoding.UTF8.GetBytes(post_Data)
         Dim post_Request As System.Net.HttpWebRequest
         Dim post_Response As System.Net.WebResponse
@@ -143,6 +146,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         Dim post_respStream As IO.StreamReader = New IO.StreamReader(post_Response.GetResponseStream)
@@ -158,11 +162,11 @@ Public Class FrmPrincipal
     ''' The response is closed directly here. No reader is created.
     ''' </summary>
     Private Function CadastraUn()
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         post_Data += "&funcao=" & "cadastra_un"
-        post_Data += "&json=" & Funcoes.geraUnidades(conFB, Empresa.Codigo)
+        post_Data += "&json=" & System.Net.WebUtility.UrlEncode(Funcoes.geraUnidades(conFB, Empresa.Codigo))
         Dim post_Stream As Byte() = Encoding.UTF8.GetBytes(post_Data)
         Dim post_Request As System.Net.HttpWebRequest
         Dim post_Response As System.Net.WebResponse
@@ -177,6 +181,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         post_Response.Close()
@@ -184,11 +189,11 @@ Public Class FrmPrincipal
         Return "ok"
     End Function
     Private Function CadastraGrupos()
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         post_Data += "&funcao=" & "cadastra_grupo"
-        post_Data += "&json=" & Funcoes.geraGrupos(conFB, Empresa.Codigo)
+        post_Data += "&json=" & System.Net.WebUtility.UrlEncode(Funcoes.geraGrupos(conFB, Empresa.Codigo))
         Dim post_Stream As Byte() = Encoding.UTF8.GetBytes(post_Data)
         Dim post_Request As System.Net.HttpWebRequest
         Dim post_Response As System.Net.WebResponse
@@ -203,6 +208,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         Dim post_respStream As IO.StreamReader = New IO.StreamReader(post_Response.GetResponseStream)
@@ -216,11 +222,11 @@ Public Class FrmPrincipal
     ''' This is the only upload typed As Boolean, and it always returns True.
     ''' </summary>
     Private Function CadastraSubGrupo() As Boolean
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         post_Data += "&funcao=" & "cadastra_subgrupo"
-        post_Data += "&json=" & Funcoes.geraSubGrupos(conFB, Empresa.Codigo)
+        post_Data += "&json=" & System.Net.WebUtility.UrlEncode(Funcoes.geraSubGrupos(conFB, Empresa.Codigo))
         Dim post_Stream As Byte() = Encoding.UTF8.GetBytes(post_Data)
         Dim post_Request As System.Net.HttpWebRequest
         Dim post_Response As System.Net.WebResponse
@@ -235,6 +241,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         post_Request.Abort()
@@ -327,8 +334,9 @@ Public Class FrmPrincipal
         While reader.Read()
             Atualiza_pedidos(conFB, Empresa, CStr(reader("JSON")), True)
         End While
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        con.Close()
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         ' This request carries no json field. consulta_pedido only needs the credentials and
         ' company code.
@@ -348,6 +356,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         Dim post_respStream As IO.StreamReader = New IO.StreamReader(post_Response.GetResponseStream)
@@ -378,8 +387,8 @@ Public Class FrmPrincipal
         btnEnviaDados.Enabled = True
     End Sub
     Private Function LimpaDados()
-        Dim post_Data As String = "usuario=" & Empresa.Usuario
-        post_Data += "&senha=" & Empresa.Senha
+        Dim post_Data As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
+        post_Data += "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         post_Data += "&cod_empresa=" & Empresa.Codigo
         ' limpa_dados sends no payload. It runs only from EnviaDados when Carga Completa is
         ' checked.
@@ -398,6 +407,7 @@ Public Class FrmPrincipal
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
         post_Response = post_Request.GetResponse
         Dim post_respStream As IO.StreamReader = New IO.StreamReader(post_Response.GetResponseStream)

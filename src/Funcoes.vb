@@ -33,8 +33,8 @@ Module Funcoes
         Dim dataPost As String
         Dim data_version As Integer
         Dim postData As String
-        dataPost = "usuario=" & Empresa.Usuario
-        dataPost = dataPost & "&senha=" & Empresa.Senha
+        dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
+        dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         dataPost = dataPost & "&cod_empresa=" & Empresa.Codigo
         dataPost = dataPost & "&funcao=consulta_versao_clientes"
 
@@ -58,7 +58,9 @@ Module Funcoes
             stream.Write(byteArray, 0, byteArray.Length)
             stream.Close()
         Catch ex As Exception
+            MessageBox.Show("Não foi possivel se conectar com o servidor, Por favor verifique a internet e tente mais tarde", "MC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
 
 
@@ -268,14 +270,13 @@ Module Funcoes
         Dim dataPost As String
         Dim data_version As Integer
         Dim postData As String
-        dataPost = "usuario=" & Empresa.Usuario
-        dataPost = dataPost & "&senha=" & Empresa.Senha
+        dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
+        dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         dataPost = dataPost & "&cod_empresa=" & Empresa.Codigo
         dataPost = dataPost & "&funcao=cadastra_cliente2"
 
-        ' The JSON goes into the body without URL encoding. What the service receives depends on
-        ' the characters the callers stripped beforehand.
-        dataPost = dataPost & "&json=" & Json
+        ' Every value is URL-encoded, so the service receives the JSON as the caller built it.
+        dataPost = dataPost & "&json=" & WebUtility.UrlEncode(Json)
 
         Dim WResp As WebResponse
         Dim byteArray As Byte() = Encoding.UTF8.GetBytes(dataPost)
@@ -296,6 +297,7 @@ Module Funcoes
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "MC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
 
         WResp = req.GetResponse()
@@ -329,8 +331,8 @@ Module Funcoes
         Dim dataPost As String
         Dim data_version As Integer
         Dim postData As String
-        dataPost = "usuario=" & Empresa.Usuario
-        dataPost = dataPost & "&senha=" & Empresa.Senha
+        dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
+        dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         dataPost = dataPost & "&cod_empresa=" & Empresa.Codigo
         dataPost = dataPost & "&funcao=consulta_versao_produtos"
 
@@ -353,6 +355,7 @@ Module Funcoes
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se conectar com o servidor, Por favor verifique a internet e tente mais tarde", "MC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
 
 
@@ -367,7 +370,7 @@ Module Funcoes
         Dim sql As String = "Select " & Empresa.Codigo & " as emp,AC03CODI pro, AC03UN un,AC03GRUPO grup,AC03DESC desc,AC03REF REF,AN03PRC1 prc,AN03SLAM sald,AC03SBG sgru,  AN03_PRECO2 preata,AN03PRC2 preprom,AN03_QT_ATACADO qtdata,LPad(extract(year from AD03DTVE),4,'0') ||'-'||LPad(extract(month from AD03DTVE),2,'0') ||'-'||LPad(extract(day from AD03DTVE),2,'0') uvend," & _
                             "AN03CTCO crep,LPad(extract(year from AD03DTCO),4,'0') ||'-'||LPad(extract(month from AD03DTCO),2,'0') ||'-'||LPad(extract(day from AD03DTCO),2,'0') ucomp,AN03QUC qtduco,MC02NOME nforn, AC03CLAS clas,AC03_MARCA marc,AC03LTSN libe,AC03END en,AC03CBR cbar,AC03RFAB rfab " & _
                             "From MC03PRO left join mc02fornec On mc02fornec.mc02codigo = TRIM(mc03pro.ac03cfab)"
-        If CargaCompleta = False Or Empresa.EnviaSaldo = True Then
+        If CargaCompleta = False Then
             sql = sql & " WHERE "
         End If
 
@@ -409,7 +412,7 @@ Module Funcoes
             prodDict = New Dictionary(Of String, Object)
             For Each col As DataColumn In table.Columns
                 ' Same stripping as the newer product routine: quotes and '%' removed, '&' turned
-                ' into 'e', so the raw JSON cannot split the form body.
+                ' into 'e'.
                 prodDict.Add(col.ColumnName, row(col).ToString().Replace("'", "").ToString().Replace("%", "").ToString().Replace("&", "e"))
             Next
             Contador = Contador + 1
@@ -459,9 +462,8 @@ Module Funcoes
                             "LPad(extract(year from AD03DTCO),4,'0') ||'-'||LPad(extract(month from AD03DTCO),2,'0') ||'-'||LPad(extract(day from AD03DTCO),2,'0') ucomp," & _
                             "AN03CTCO crep,AN03QUC qtduco,MC02NOME nforn, AC03CLAS clas,AC03_MARCA marc,AC03LTSN libe,AC03END en,AC03CBR cbar,AC03RFAB rfab " & _
                             "From MC03PRO left join mc02fornec On mc02fornec.mc02codigo = TRIM(mc03pro.ac03cfab)"
-        ' The WHERE keyword is added when either flag holds. The filter text below is appended
-        ' only for an incremental load.
-        If CargaCompleta = False Or Empresa.EnviaSaldo = True Then
+        ' The WHERE keyword and the filter text below are added only for an incremental load.
+        If CargaCompleta = False Then
             sql = sql & " WHERE "
         End If
 
@@ -504,10 +506,8 @@ Module Funcoes
         For Each row As DataRow In table.Rows
             prodDict = New Dictionary(Of String, Object)
             For Each col As DataColumn In table.Columns
-                ' The JSON is appended raw to a form-urlencoded body. An '&' would start a new
-                ' form field and a '%' would be read as an escape, so '%' is removed and '&'
-                ' becomes 'e'. For example "A&B 10%" is sent as "AeB 10". Single quotes are
-                ' removed as well.
+                ' '%' is removed and '&' becomes 'e'. For example "A&B 10%" is sent as "AeB 10".
+                ' Single quotes are removed as well.
                 prodDict.Add(col.ColumnName, row(col).ToString().Replace("'", "").ToString().Replace("%", "").ToString().Replace("&", "e"))
             Next
             Contador = Contador + 1
@@ -571,11 +571,11 @@ Module Funcoes
         Dim dataPost As String
         Dim data_version As Integer
         Dim postData As String
-        dataPost = "usuario=" & Empresa.Usuario
-        dataPost = dataPost & "&senha=" & Empresa.Senha
+        dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
+        dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         dataPost = dataPost & "&funcao=cadastra_produtos2"
         dataPost = dataPost & "&cod_empresa=" & Empresa.Codigo
-        dataPost = dataPost & "&json=" & Json
+        dataPost = dataPost & "&json=" & WebUtility.UrlEncode(Json)
 
         Dim WResp As WebResponse
         Dim byteArray As Byte() = Encoding.UTF8.GetBytes(dataPost)
@@ -596,6 +596,7 @@ Module Funcoes
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "MC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
+            Exit Function
         End Try
 
         WResp = req.GetResponse()
@@ -976,129 +977,135 @@ Module Funcoes
 
     Public Function GravaPedido(conFB As String, codempresa As String, jsonPedidos As String) As String
         Dim serializer As New JavaScriptSerializer()
-        Dim conn As New FbConnection(conFB)
-        conn.Open()
+        Using conn As New FbConnection(conFB)
+            conn.Open()
+            ' One transaction for the whole list: an order or item that fails leaves nothing behind,
+            ' so the orders can be received again.
+            Dim tr As FbTransaction = conn.BeginTransaction()
 
-        Dim listapedidos As PedidoLista = JsonConvert.DeserializeObject(Of PedidoLista)(jsonPedidos)
+            Dim listapedidos As PedidoLista = JsonConvert.DeserializeObject(Of PedidoLista)(jsonPedidos)
 
-        Dim cn As FbCommand
-        Dim newID As ClassPedidoID
-        Dim listaIDSPedidos As New List(Of ClassPedidoID)
-        Dim qtdeitens As Integer = 0
-        Dim idpedido As Integer = 0
+            Dim cn As FbCommand
+            Dim newID As ClassPedidoID
+            Dim listaIDSPedidos As New List(Of ClassPedidoID)
+            Dim qtdeitens As Integer = 0
+            Dim idpedido As Integer = 0
 
-        ' Each order from the mobile device becomes one pre-sale header plus one item row per
-        ' product.
-        For j = 0 To listapedidos.pedidos.Count - 1
-            'pega qual o id do proximo pedido
-            Dim sqlPedido As String = " select MAX(AN130_PEDIDO) + 1 ID_PEDIDOS from MC130_PREVENDA"
+            ' Each order from the mobile device becomes one pre-sale header plus one item row per
+            ' product.
+            For j = 0 To listapedidos.pedidos.Count - 1
+                'pega qual o id do proximo pedido
+                Dim sqlPedido As String = " select MAX(AN130_PEDIDO) + 1 ID_PEDIDOS from MC130_PREVENDA"
 
-            ' The next pre-sale number is the current maximum plus one, read again for every order
-            ' in the list.
-            cn = New FbCommand(sqlPedido, conn)
-            Try
-                Dim dr As FbDataReader = cn.ExecuteReader()
-                dr.Read()
+                ' The next pre-sale number is the current maximum plus one, read again for every order
+                ' in the list.
+                cn = New FbCommand(sqlPedido, conn, tr)
+                Try
+                    Dim dr As FbDataReader = cn.ExecuteReader()
+                    dr.Read()
 
-                ' On an empty table MAX returns null. Converting that to Integer throws, which is
-                ' what sends the flow to the catch.
-                idpedido = dr("ID_PEDIDOS")
-            Catch ex As Exception
-                'tava vazio a tabela e gerava uma excess
-                idpedido = 1
-            End Try
-            Dim sqlBaixarEst As String = " SELECT MC_PV_BAIXAR_EST from MCCONFIG2000"
-            cn = New FbCommand(sqlBaixarEst, conn)
-            Dim BaixarEst As String = ""
-            Try
-                Dim dr As FbDataReader = cn.ExecuteReader()
-                dr.Read()
-                BaixarEst = dr("MC_PV_BAIXAR_EST")
-            Catch ex As Exception
-                'Se nao tiver o param cadastrado, assume N
-                BaixarEst = "N"
-            End Try
+                    ' On an empty table MAX returns null. Converting that to Integer throws, which is
+                    ' what sends the flow to the catch.
+                    idpedido = dr("ID_PEDIDOS")
+                    dr.Close()
+                Catch ex As Exception
+                    'tava vazio a tabela e gerava uma excess
+                    idpedido = 1
+                End Try
+                Dim sqlBaixarEst As String = " SELECT MC_PV_BAIXAR_EST from MCCONFIG2000"
+                cn = New FbCommand(sqlBaixarEst, conn, tr)
+                Dim BaixarEst As String = ""
+                Try
+                    Dim dr As FbDataReader = cn.ExecuteReader()
+                    dr.Read()
+                    BaixarEst = dr("MC_PV_BAIXAR_EST")
+                    dr.Close()
+                Catch ex As Exception
+                    'Se nao tiver o param cadastrado, assume N
+                    BaixarEst = "N"
+                End Try
 
-            Dim sqlTipoMobile As String = " SELECT MC01ROTA from MC01CLIENTE WHERE MC01CODIGO = @cliente"
-            cn = New FbCommand(sqlTipoMobile, conn)
-            cn.Parameters.AddWithValue("@cliente", listapedidos.pedidos(j).cli)
-            ' tv starts as "N" but becomes "" when the customer has no row or the read fails.
-            Dim tv As String = "N"
-            Try
-                Dim dr As FbDataReader = cn.ExecuteReader()
-                dr.Read()
-                ' The customer's route code is what gets stored in AC130_PLACA for this order.
-                tv = dr("MC01ROTA")
-            Catch ex As Exception
-                tv = ""
-            End Try
-            Dim sqlInsert As String = "INSERT INTO MC130_PREVENDA(AN130_PEDIDO," &
-                "AD130_EMISSAO,AN130_CLIENTE,AN130_VENDEDOR,AC130_FRPGTO,AC130_TIPOPEDIDO," &
-                "AC130_BAIXARESTOQUE,AC130_PRECOPROD,AC130_SIT,AC130_TIPOPRECO,AC130_PLACA," &
-                "AC130_ORIGEM,AC130_OBS1,AC130_TIPOVENDA,AN130_PEDIDO_PALM,AC130_OBS2,AC130_SIT_PREVENDA)" &
-                "VALUES(@pedido,@emissao,@cliente,@vendedor,@frpgto,'N',@baixarest,'S','A','D',@placa,@origem,'','V',@pedidopalm,@obs,'N')"
-            cn = New FbCommand(sqlInsert, conn)
-            cn.Parameters.AddWithValue("@pedido", idpedido)
-            ' DateTime.Parse uses the workstation's culture to read the emission text. The time
-            ' part is dropped before saving.
-            cn.Parameters.AddWithValue("@emissao", DateTime.Parse(listapedidos.pedidos(j).emi).Date)
-            cn.Parameters.AddWithValue("@cliente", listapedidos.pedidos(j).cli)
-            cn.Parameters.AddWithValue("@vendedor", listapedidos.pedidos(j).ven)
-            ' Concatenating with "" turns a missing value into an empty string instead of a null
-            ' parameter.
-            cn.Parameters.AddWithValue("@frpgto", listapedidos.pedidos(j).fmr & "")
-            cn.Parameters.AddWithValue("@baixarest", BaixarEst)
-            cn.Parameters.AddWithValue("@placa", tv)
-            ' The origin marks the order as mobile and carries its device id. Order 57 is stored
-            ' as "MB:57".
-            cn.Parameters.AddWithValue("@origem", "MB:" & listapedidos.pedidos(j).id_ped)
-            cn.Parameters.AddWithValue("@pedidopalm", listapedidos.pedidos(j).id_ped)
-            cn.Parameters.AddWithValue("@obs", listapedidos.pedidos(j).obsped & "")
-            ' No transaction is opened, so each insert commits on its own. A failure in a later
-            ' item leaves the header and earlier items in place.
-            cn.ExecuteNonQuery()
-
-            Dim listaID As New List(Of ItemPedidoID)
-            qtdeitens = 0
-            ' All items share the header's number. listaID collects the product ids so the service
-            ' can be told which items were received.
-            For i = 0 To listapedidos.pedidos(j).itens.Count - 1
-                Dim newIDItem As New ItemPedidoID
-                newIDItem.id_item = listapedidos.pedidos(j).itens(i).id_prod
-                listaID.Add(newIDItem)
-                'envia o comando de insert para cada item
-                qtdeitens = qtdeitens + 1
-                sqlInsert = "INSERT INTO MC140_ITEMPREVENDA(AN140_PEDIDO,AC140_PRODUTO,AN140_QTDE,AN140_VALOR,AN140_SAIDA,AN140_RETORNO)" &
-                    "VALUES(@pedido,@produto,@qtde,@valor,0,0)"
-                cn = New FbCommand(sqlInsert, conn)
+                Dim sqlTipoMobile As String = " SELECT MC01ROTA from MC01CLIENTE WHERE MC01CODIGO = @cliente"
+                cn = New FbCommand(sqlTipoMobile, conn, tr)
+                cn.Parameters.AddWithValue("@cliente", listapedidos.pedidos(j).cli)
+                ' tv starts as "N" but becomes "" when the customer has no row or the read fails.
+                Dim tv As String = "N"
+                Try
+                    Dim dr As FbDataReader = cn.ExecuteReader()
+                    dr.Read()
+                    ' The customer's route code is what gets stored in AC130_PLACA for this order.
+                    tv = dr("MC01ROTA")
+                    dr.Close()
+                Catch ex As Exception
+                    tv = ""
+                End Try
+                Dim sqlInsert As String = "INSERT INTO MC130_PREVENDA(AN130_PEDIDO," &
+                    "AD130_EMISSAO,AN130_CLIENTE,AN130_VENDEDOR,AC130_FRPGTO,AC130_TIPOPEDIDO," &
+                    "AC130_BAIXARESTOQUE,AC130_PRECOPROD,AC130_SIT,AC130_TIPOPRECO,AC130_PLACA," &
+                    "AC130_ORIGEM,AC130_OBS1,AC130_TIPOVENDA,AN130_PEDIDO_PALM,AC130_OBS2,AC130_SIT_PREVENDA)" &
+                    "VALUES(@pedido,@emissao,@cliente,@vendedor,@frpgto,'N',@baixarest,'S','A','D',@placa,@origem,'','V',@pedidopalm,@obs,'N')"
+                cn = New FbCommand(sqlInsert, conn, tr)
                 cn.Parameters.AddWithValue("@pedido", idpedido)
-                cn.Parameters.AddWithValue("@produto", listapedidos.pedidos(j).itens(i).id_prod & "")
-                ' A comma decimal is turned into a dot and parsed with the invariant culture, so
-                ' "2,5" and "2.5" both become 2.5.
-                cn.Parameters.AddWithValue("@qtde", Decimal.Parse(listapedidos.pedidos(j).itens(i).qtd.ToString().Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
-                cn.Parameters.AddWithValue("@valor", Decimal.Parse(listapedidos.pedidos(j).itens(i).vun.ToString().Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
+                ' DateTime.Parse uses the workstation's culture to read the emission text. The time
+                ' part is dropped before saving.
+                cn.Parameters.AddWithValue("@emissao", DateTime.Parse(listapedidos.pedidos(j).emi).Date)
+                cn.Parameters.AddWithValue("@cliente", listapedidos.pedidos(j).cli)
+                cn.Parameters.AddWithValue("@vendedor", listapedidos.pedidos(j).ven)
+                ' Concatenating with "" turns a missing value into an empty string instead of a null
+                ' parameter.
+                cn.Parameters.AddWithValue("@frpgto", listapedidos.pedidos(j).fmr & "")
+                cn.Parameters.AddWithValue("@baixarest", BaixarEst)
+                cn.Parameters.AddWithValue("@placa", tv)
+                ' The origin marks the order as mobile and carries its device id. Order 57 is stored
+                ' as "MB:57".
+                cn.Parameters.AddWithValue("@origem", "MB:" & listapedidos.pedidos(j).id_ped)
+                cn.Parameters.AddWithValue("@pedidopalm", listapedidos.pedidos(j).id_ped)
+                cn.Parameters.AddWithValue("@obs", listapedidos.pedidos(j).obsped & "")
                 cn.ExecuteNonQuery()
+
+                Dim listaID As New List(Of ItemPedidoID)
+                qtdeitens = 0
+                ' All items share the header's number. listaID collects the product ids so the service
+                ' can be told which items were received.
+                For i = 0 To listapedidos.pedidos(j).itens.Count - 1
+                    Dim newIDItem As New ItemPedidoID
+                    newIDItem.id_item = listapedidos.pedidos(j).itens(i).id_prod
+                    listaID.Add(newIDItem)
+                    'envia o comando de insert para cada item
+                    qtdeitens = qtdeitens + 1
+                    sqlInsert = "INSERT INTO MC140_ITEMPREVENDA(AN140_PEDIDO,AC140_PRODUTO,AN140_QTDE,AN140_VALOR,AN140_SAIDA,AN140_RETORNO)" &
+                        "VALUES(@pedido,@produto,@qtde,@valor,0,0)"
+                    cn = New FbCommand(sqlInsert, conn, tr)
+                    cn.Parameters.AddWithValue("@pedido", idpedido)
+                    cn.Parameters.AddWithValue("@produto", listapedidos.pedidos(j).itens(i).id_prod & "")
+                    ' A comma decimal is turned into a dot and parsed with the invariant culture, so
+                    ' "2,5" and "2.5" both become 2.5.
+                    cn.Parameters.AddWithValue("@qtde", Decimal.Parse(listapedidos.pedidos(j).itens(i).qtd.ToString().Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
+                    cn.Parameters.AddWithValue("@valor", Decimal.Parse(listapedidos.pedidos(j).itens(i).vun.ToString().Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
+                    cn.ExecuteNonQuery()
+                Next
+                'coloca as informaçoes no objeto  para gerar o json
+                newID = New ClassPedidoID
+                newID.cod_empresa = codempresa
+                newID.id_pedido = listapedidos.pedidos(j).id_ped
+                newID.codigo_vendedor = listapedidos.pedidos(j).ven
+                newID.items = listaID
+                listaIDSPedidos.Add(newID)
+                ' The message shows the local pre-sale number, not the device's order id.
+                frmprincipal.txtResuldado.AppendText("Pedido numero: " & idpedido & " Recebido com " & qtdeitens & " itens." & vbCrLf)
+                frmprincipal.txtResuldado.Refresh()
             Next
-            'coloca as informaçoes no objeto  para gerar o json
-            newID = New ClassPedidoID
-            newID.cod_empresa = codempresa
-            newID.id_pedido = listapedidos.pedidos(j).id_ped
-            newID.codigo_vendedor = listapedidos.pedidos(j).ven
-            newID.items = listaID
-            listaIDSPedidos.Add(newID)
-            ' The message shows the local pre-sale number, not the device's order id.
-            frmprincipal.txtResuldado.AppendText("Pedido numero: " & idpedido & " Recebido com " & qtdeitens & " itens." & vbCrLf)
+            tr.Commit()
+            conn.Close()
+            frmprincipal.txtResuldado.AppendText("Pedidos Recebidos com Sucesso!")
             frmprincipal.txtResuldado.Refresh()
-        Next
-        conn.Close()
-        frmprincipal.txtResuldado.AppendText("Pedidos Recebidos com Sucesso!")
-        frmprincipal.txtResuldado.Refresh()
-        ' The reply shape is
-        ' {"pedidosids":[{cod_empresa,id_pedido,codigo_vendedor,items:[{id_item}]}]}, with
-        ' id_pedido being the device's order id.
-        Dim retorno = "{" & Chr(34) & "pedidosids" & Chr(34) & ":" & serializer.Serialize(listaIDSPedidos) & "}"
-        SalvaLog("atualizaPedidos.txt", retorno, "")
-        Return retorno
+            ' The reply shape is
+            ' {"pedidosids":[{cod_empresa,id_pedido,codigo_vendedor,items:[{id_item}]}]}, with
+            ' id_pedido being the device's order id.
+            Dim retorno = "{" & Chr(34) & "pedidosids" & Chr(34) & ":" & serializer.Serialize(listaIDSPedidos) & "}"
+            SalvaLog("atualizaPedidos.txt", retorno, "")
+            Return retorno
+        End Using
 
     End Function
 
@@ -1110,11 +1117,11 @@ Module Funcoes
 
         Dim metodoPost As String
 
-        metodoPost = "usuario=" & Empresa.Usuario
-        metodoPost = metodoPost & "&senha=" & Empresa.Senha
+        metodoPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
+        metodoPost = metodoPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         metodoPost = metodoPost & "&cod_empresa=" & Empresa.Codigo
         metodoPost = metodoPost & "&funcao=atualiza_status_pedidos"
-        metodoPost = metodoPost & "&json=" & JsonIDPedidos
+        metodoPost = metodoPost & "&json=" & WebUtility.UrlEncode(JsonIDPedidos)
 
         Dim byteArray As Byte() = Encoding.UTF8.GetBytes(metodoPost)
 
@@ -1138,6 +1145,7 @@ Module Funcoes
             Dim cn As New FbCommand(SQLSalvaRetorno, conn)
             cn.Parameters.AddWithValue("@json", JsonIDPedidos & "")
             cn.ExecuteNonQuery()
+            conn.Close()
             MessageBox.Show("Não foi possivel se conecetar com o servidor, Por favor verifique a internet e tente mais tarde", "MC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' This path leaves without a return value, so the caller receives Nothing rather than
             ' False.
@@ -1162,10 +1170,11 @@ Module Funcoes
             conn.Open()
             Dim cn As New FbCommand(SQLSalvaRetorno, conn)
             cn.ExecuteNonQuery()
+            conn.Close()
         End If
         loSr.Close()
         req.Abort()
-
+        Return True
 
     End Function
 
@@ -1176,8 +1185,8 @@ Module Funcoes
         Dim req As HttpWebRequest = WebRequest.CreateHttp(Empresa.EnderecoWS)
         Dim WResp As WebResponse
         Dim metodoPost As String
-        metodoPost = "usuario=" & Empresa.Usuario
-        metodoPost = metodoPost & "&senha=" & Empresa.Senha
+        metodoPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
+        metodoPost = metodoPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         metodoPost = metodoPost & "&cod_empresa=" & Empresa.Codigo
         metodoPost = metodoPost & "&funcao=consulta_usuario"
 
@@ -1198,7 +1207,7 @@ Module Funcoes
         Catch ex As Exception
             MessageBox.Show("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", "MC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Application.Exit()
-
+            Exit Function
         End Try
 
         Try

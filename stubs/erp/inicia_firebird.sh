@@ -1,7 +1,7 @@
 #!/bin/bash
 # Starts the local Firebird server (Debian's firebird3.0-server) with SYSDBA's password set to
-# masterkey, the login the program uses. Run as root; a server that already takes that login is
-# left as it is.
+# masterkey, the login that McBancoFB.ini gives the program. Run as root; a server that already
+# takes that login is left as it is.
 entra() { fbsvcmgr localhost:service_mgr -user SYSDBA -password masterkey -info_server_version >/dev/null 2>&1; }
 entra && exit 0
 pkill -x fbguard; pkill -x firebird; sleep 1

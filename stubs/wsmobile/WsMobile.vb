@@ -1,6 +1,6 @@
 ' Stand-in for the mobile sales web service that Integracao_mobile posts to (the real service
-' can't be had here). It takes the same form posts (usuario, senha in Base64, cod_empresa, funcao
-' and json appended raw, last) and answers from the users in usuarios.txt
+' can't be had here). It takes the same URL-encoded form posts (usuario, senha in Base64,
+' cod_empresa, funcao and json) and answers from the users in usuarios.txt
 ' (empresa;login;senha;tipo;nome da empresa) and from what it was sent, kept as files in its data
 ' folder: one folder a company with a file a table and the product and customer versions, and
 ' pedidos.json, where the phones' orders are written by hand or by a test.
@@ -45,18 +45,12 @@ Public Module WsMobile
     End Sub
 
     Function Responde(corpo As String) As String
-        ' The json field is appended raw and last, so everything after it belongs to it.
-        Dim json As String = ""
-        Dim i As Integer = corpo.IndexOf("&json=")
-        If i >= 0 Then
-            json = corpo.Substring(i + 6)
-            corpo = corpo.Substring(0, i)
-        End If
         Dim campos As New Dictionary(Of String, String)
         For Each par As String In corpo.Split("&"c)
             Dim p As Integer = par.IndexOf("="c)
-            If p > 0 Then campos(par.Substring(0, p)) = par.Substring(p + 1)
+            If p > 0 Then campos(par.Substring(0, p)) = WebUtility.UrlDecode(par.Substring(p + 1))
         Next
+        Dim json As String = If(campos.ContainsKey("json"), campos("json"), "")
         Dim senha As String = ""
         Try
             senha = Encoding.UTF8.GetString(Convert.FromBase64String(campos("senha")))

@@ -31,7 +31,7 @@ Module Ambiente
             lote.AppendSqlStatements(script)
             lote.Execute()
         End Using
-        File.WriteAllLines(Path.Combine(Application.StartupPath, "McBancoFB.ini"), {"HOST=localhost", "LOCAL=" & banco, "TIPO=LOCAL", "URLWS=" & EnderecoWS})
+        File.WriteAllLines(Path.Combine(Application.StartupPath, "McBancoFB.ini"), {"HOST=localhost", "LOCAL=" & banco, "TIPO=LOCAL", "USUARIO=SYSDBA", "SENHA=masterkey", "URLWS=" & EnderecoWS})
         If Not wsIniciado Then
             WsMobile.WsMobile.Inicia(EnderecoWS, PastaWS)
             wsIniciado = True
@@ -42,6 +42,9 @@ Module Ambiente
         File.Delete(Path.Combine(PastaWS, "pedidos.json"))
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "im_" & Guid.NewGuid().ToString("N"))).FullName
         Directory.CreateDirectory("logs")
+        ' A quit that Application.Exit posted in an earlier test is taken here, or it would close
+        ' this test's first message box.
+        Application.DoEvents()
         Mensagens.Clear()
         ' MessageBox.Show blocks under Mono: a timer on the test's own thread closes each box and
         ' keeps its text.

@@ -3,7 +3,7 @@ Imports Newtonsoft.Json.Linq
 Public Class EnvioTeste
     Sub PreencheErp()
         Sql("INSERT INTO MC04REP (AC04CODIGO, AC04NOME) VALUES ('1', 'VENDEDOR UM')")
-        Sql("INSERT INTO MC03_UNIDADE_FISCAL VALUES ('UN', 'UNIDADE')")
+        Sql("INSERT INTO MC03_UNIDADE_FISCAL VALUES ('UN', 'UNIDADE & CAIXA 100%')")
         Sql("INSERT INTO MC12GRUPO VALUES ('1', 'BEBIDAS')")
         Sql("INSERT INTO MC31SUBGRUPO VALUES ('1', '1', 'REFRIGERANTES')")
         Sql("INSERT INTO MC444_COND_PGTO VALUES (1, 'A VISTA', 1)")
@@ -11,7 +11,7 @@ Public Class EnvioTeste
         Sql("INSERT INTO MC13ROTACARGA VALUES ('R1', 'ROTA CENTRO')")
         Sql("INSERT INTO MC03PRO (AC03CODI, AC03DESC, AD03DTAP, AD03DTVE, AD03DTCO) VALUES ('1001', 'O''BRIEN & FILHOS 10%', '2020-01-10', '2020-01-10', '2020-01-10')")
         Sql("INSERT INTO MC03PRO (AC03CODI, AC03DESC, AD03DTAP, AD03DTVE, AD03DTCO) VALUES ('1002', 'AGUA', '2020-01-10', '2020-01-10', '2020-01-10')")
-        Sql("INSERT INTO MC01CLIENTE (MC01CODIGO, MC01NOME, MC01_DT_ALTERACAO) VALUES (1, 'MERCADO UM', '2020-01-10')")
+        Sql("INSERT INTO MC01CLIENTE (MC01CODIGO, MC01NOME, MC01_DT_ALTERACAO) VALUES (1, 'MERCADO UM + FILHOS & CIA', '2020-01-10')")
         Sql("INSERT INTO MC01CLIENTE (MC01CODIGO, MC01NOME, MC01_DT_ALTERACAO) VALUES (2, 'MERCADO DOIS', '2020-01-10')")
     End Sub
 
@@ -25,6 +25,8 @@ Public Class EnvioTeste
         PreparaAmbiente()
         PreencheErp()
         Entra("vendedor", "1234")
+        ' A full load with the balance flag set sends every product too.
+        MyProject.Forms.FrmPrincipal.Empresa.EnviaSaldo = True
         Envia(True)
 
         For Each tabela As String In {"vendedores", "unidade", "grupo", "subgrupo", "formas_pagamento", "duplicatas", "rotas"}
@@ -34,6 +36,9 @@ Public Class EnvioTeste
         Assert.Equal(2, Recebidos("cliente").Count)
         ' Product values lose quotes and '%', and '&' becomes 'e'.
         Assert.Equal("OBRIEN e FILHOS 10", CStr(Recebidos("produtos").Where(Function(p) CStr(p("PRO")) = "1001").Single()("DESC")))
+        ' The other tables' values and the customers' arrive whole.
+        Assert.Equal("UNIDADE & CAIXA 100%", CStr(Recebidos("unidade")(0)("DESC")))
+        Assert.Equal("MERCADO UM + FILHOS & CIA", CStr(Recebidos("cliente").Where(Function(c) CStr(c("ID")) = "1").Single()("NOM")))
         Assert.EndsWith("Dados Enviados com Sucesso!!!" & vbNewLine, MyProject.Forms.FrmPrincipal.txtStatusEnvio.Text)
         Assert.Contains("MERCADO DOIS", File.ReadAllText("logs/geraClientes.txt"))
         Assert.Empty(Mensagens)
@@ -57,6 +62,17 @@ Public Class EnvioTeste
         Envia(False)
         Assert.EndsWith("Dados Enviados com Sucesso!!!" & vbNewLine, MyProject.Forms.FrmPrincipal.txtStatusEnvio.Text)
         Assert.Empty(Mensagens)
+    End Sub
+
+    <Fact>
+    Sub ServicoForaDoArNoEnvioAvisaEPara()
+        PreparaAmbiente()
+        PreencheErp()
+        Entra("vendedor", "1234")
+        MyProject.Forms.FrmPrincipal.Empresa.EnderecoWS = "http://localhost:1/ws/mobile/"
+        MyProject.Forms.FrmPrincipal.EnviaDados()
+
+        Assert.Contains("Não foi possivel se convetar com o servidor, Por favor verifique a internet e tente mais tarde", Mensagens)
     End Sub
 
     <Fact>

@@ -17,4 +17,21 @@ Public Class InicioTeste
         MyProject.Forms.FrmLogin.Show()
         Assert.Empty(Mensagens)
     End Sub
+
+    <Fact>
+    Sub ArquivoDeConfiguracaoDaOBancoEOLogin()
+        PreparaAmbiente()
+        Dim ini As String = Path.Combine(Application.StartupPath, "McBancoFB.ini")
+        Dim texto As String = File.ReadAllText(ini)
+        File.Delete(ini)
+        MyProject.Forms.FrmLogin.Show()
+        Assert.Equal({"Nao foi localizado o arquivo de configuração de base de dados"}, Mensagens)
+        Assert.True(MyProject.Forms.FrmLogin.Visible)
+
+        ' The database login is the file's: with another password the database is not reached.
+        MyProject.Forms.FrmLogin = Nothing
+        File.WriteAllText(ini, texto.Replace("SENHA=masterkey", "SENHA=errada"))
+        MyProject.Forms.FrmLogin.Show()
+        Assert.Equal(0, Sql("select count(*) from rdb$relations where rdb$relation_name = 'MOBILE_TBL_USUARIO_WS'"))
+    End Sub
 End Class

@@ -22,6 +22,15 @@ Public Class LoginTeste
     End Sub
 
     <Fact>
+    Sub UsuarioESenhaComSimbolosChegamInteirosAoServico()
+        PreparaAmbiente()
+        Entra("loja&cia", "senha>")
+
+        Assert.True(MyProject.Forms.FrmPrincipal.Visible)
+        Assert.Equal("ok", Funcoes.TestaUsuario(MyProject.Forms.FrmPrincipal.Empresa))
+    End Sub
+
+    <Fact>
     Sub UsuarioDeConsultaNaoVeORecebimento()
         PreparaAmbiente()
         Entra("consulta", "1234")

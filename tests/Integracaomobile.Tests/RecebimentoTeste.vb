@@ -1,3 +1,5 @@
+Imports Newtonsoft.Json.Linq
+
 Public Class RecebimentoTeste
     Const Pedido57 As String = "{""cod_empresa"":""1"",""id_ped"":57,""cli"":5,""ven"":3,""emi"":""2026-12-10"",""fmr"":""1"",""obsped"":""cedo"",""itens"":[{""id_prod"":""1001"",""qtd"":""2,5"",""vun"":""7.5""},{""id_prod"":""1002"",""qtd"":""1"",""vun"":""20""}]}"
     Const Pedido58 As String = "{""cod_empresa"":""1"",""id_ped"":58,""cli"":5,""ven"":3,""emi"":""2026-12-11"",""itens"":[{""id_prod"":""1001"",""qtd"":""3"",""vun"":""7.5""}]}"
@@ -33,6 +35,21 @@ Public Class RecebimentoTeste
         Assert.Equal({NenhumPedido}, Mensagens)
         Assert.Equal(3L, CLng(Sql("select count(*) from MC130_PREVENDA")))
         Assert.Contains(NenhumPedido, File.ReadAllText("logs/logRecebimentos.txt"))
+        ' Every connection the program opened is given back: only this query's own is left.
+        FbConnection.ClearAllPools()
+        Assert.Equal(1, Sql("select count(*) from mon$attachments where mon$system_flag = 0"))
+    End Sub
+
+    <Fact>
+    Sub ItemInvalidoNaoDeixaNadaGravadoEOsPedidosFicamNoServico()
+        PreparaAmbiente()
+        PedidosNoServico(Pedido58, Pedido57.Replace("""qtd"":""1""", """qtd"":""um"""))
+        Entra("vendedor", "1234")
+        Assert.Throws(Of FormatException)(Sub() Recebe())
+
+        Assert.Equal(0, Sql("select count(*) from MC130_PREVENDA"))
+        Assert.Equal(0, Sql("select count(*) from MC140_ITEMPREVENDA"))
+        Assert.Equal(2, JObject.Parse(File.ReadAllText(Path.Combine(PastaWS, "pedidos.json")))("pedidos").Count(Function(p) p("recebido") Is Nothing))
     End Sub
 
     <Fact>
