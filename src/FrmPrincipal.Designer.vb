@@ -24,8 +24,8 @@ Partial Class FrmPrincipal
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmPrincipal))
         Me.tabRecebimento = New System.Windows.Forms.TabPage()
-        Me.lbllineraconfig = New System.Windows.Forms.Label()
-        Me.txtResuldado = New System.Windows.Forms.TextBox()
+        Me.lblliberaconfig = New System.Windows.Forms.Label()
+        Me.txtResultado = New System.Windows.Forms.TextBox()
         Me.btnBaixaPedidos = New System.Windows.Forms.Button()
         Me.tabEnvio = New System.Windows.Forms.TabPage()
         Me.chkCargaCompleta = New System.Windows.Forms.CheckBox()
@@ -39,8 +39,8 @@ Partial Class FrmPrincipal
         '
         'tabRecebimento
         '
-        Me.tabRecebimento.Controls.Add(Me.lbllineraconfig)
-        Me.tabRecebimento.Controls.Add(Me.txtResuldado)
+        Me.tabRecebimento.Controls.Add(Me.lblliberaconfig)
+        Me.tabRecebimento.Controls.Add(Me.txtResultado)
         Me.tabRecebimento.Controls.Add(Me.btnBaixaPedidos)
         Me.tabRecebimento.Location = New System.Drawing.Point(4, 22)
         Me.tabRecebimento.Name = "tabRecebimento"
@@ -49,25 +49,25 @@ Partial Class FrmPrincipal
         Me.tabRecebimento.Text = "Recebimento"
         Me.tabRecebimento.UseVisualStyleBackColor = True
         '
-        'lbllineraconfig
+        'lblliberaconfig
         '
-        Me.lbllineraconfig.AutoSize = True
-        Me.lbllineraconfig.ForeColor = System.Drawing.SystemColors.ButtonHighlight
-        Me.lbllineraconfig.Location = New System.Drawing.Point(222, 239)
-        Me.lbllineraconfig.Name = "lbllineraconfig"
-        Me.lbllineraconfig.Size = New System.Drawing.Size(88, 13)
-        Me.lbllineraconfig.TabIndex = 15
-        Me.lbllineraconfig.Text = "LIBERA CONFIG"
+        Me.lblliberaconfig.AutoSize = True
+        Me.lblliberaconfig.ForeColor = System.Drawing.SystemColors.ButtonHighlight
+        Me.lblliberaconfig.Location = New System.Drawing.Point(222, 239)
+        Me.lblliberaconfig.Name = "lblliberaconfig"
+        Me.lblliberaconfig.Size = New System.Drawing.Size(88, 13)
+        Me.lblliberaconfig.TabIndex = 15
+        Me.lblliberaconfig.Text = "LIBERA CONFIG"
         '
-        'txtResuldado
+        'txtResultado
         '
-        Me.txtResuldado.Location = New System.Drawing.Point(2, 57)
-        Me.txtResuldado.Multiline = True
-        Me.txtResuldado.Name = "txtResuldado"
-        Me.txtResuldado.ReadOnly = True
-        Me.txtResuldado.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
-        Me.txtResuldado.Size = New System.Drawing.Size(313, 179)
-        Me.txtResuldado.TabIndex = 9
+        Me.txtResultado.Location = New System.Drawing.Point(2, 57)
+        Me.txtResultado.Multiline = True
+        Me.txtResultado.Name = "txtResultado"
+        Me.txtResultado.ReadOnly = True
+        Me.txtResultado.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        Me.txtResultado.Size = New System.Drawing.Size(313, 179)
+        Me.txtResultado.TabIndex = 9
         '
         'btnBaixaPedidos
         '
@@ -154,8 +154,8 @@ Partial Class FrmPrincipal
 
     End Sub
     Friend WithEvents tabRecebimento As System.Windows.Forms.TabPage
-    Friend WithEvents lbllineraconfig As System.Windows.Forms.Label
-    Friend WithEvents txtResuldado As System.Windows.Forms.TextBox
+    Friend WithEvents lblliberaconfig As System.Windows.Forms.Label
+    Friend WithEvents txtResultado As System.Windows.Forms.TextBox
     Friend WithEvents btnBaixaPedidos As System.Windows.Forms.Button
     Friend WithEvents tabEnvio As System.Windows.Forms.TabPage
     Friend WithEvents chkCargaCompleta As System.Windows.Forms.CheckBox

@@ -18,7 +18,7 @@ Public Class FrmPrincipal
         ' The button stays disabled while the work runs on the UI thread, so a second click cannot
         ' start an overlapping download.
         btnBaixaPedidos.Enabled = False
-        txtResuldado.Text = ""
+        txtResultado.Text = ""
         ' The work runs only when TestaUsuario returns exactly "ok". Any other text skips the run,
         ' and the button is re-enabled below.
         If Funcoes.TestaUsuario(Empresa) = "ok" Then
@@ -366,7 +366,7 @@ Public Class FrmPrincipal
         ' body is treated as order data.
         If dados = "null" Then
             MessageBox.Show("Não Localizado pedidos a serem descarregados!", "CYNOVIA Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            txtResuldado.AppendText("Não Localizado pedidos a serem descarregados!")
+            txtResultado.AppendText("Não Localizado pedidos a serem descarregados!")
         Else
             Dim num_pedidos As String = ""
             ' GravaPedido writes the orders into the local database and returns their numbers.
@@ -375,7 +375,7 @@ Public Class FrmPrincipal
             Atualiza_pedidos(conFB, Empresa, num_pedidos, False)
         End If
         ' History is saved on both branches, including the "no orders" message.
-        SalvaHistorico(txtResuldado.Text)
+        SalvaHistorico(txtResultado.Text)
         Return "ok"
     End Function
 

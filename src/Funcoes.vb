@@ -1092,13 +1092,13 @@ Module Funcoes
                 newID.items = listaID
                 listaIDSPedidos.Add(newID)
                 ' The message shows the local pre-sale number, not the device's order id.
-                frmprincipal.txtResuldado.AppendText("Pedido numero: " & idpedido & " Recebido com " & qtdeitens & " itens." & vbCrLf)
-                frmprincipal.txtResuldado.Refresh()
+                frmprincipal.txtResultado.AppendText("Pedido numero: " & idpedido & " Recebido com " & qtdeitens & " itens." & vbCrLf)
+                frmprincipal.txtResultado.Refresh()
             Next
             tr.Commit()
             conn.Close()
-            frmprincipal.txtResuldado.AppendText("Pedidos Recebidos com Sucesso!")
-            frmprincipal.txtResuldado.Refresh()
+            frmprincipal.txtResultado.AppendText("Pedidos Recebidos com Sucesso!")
+            frmprincipal.txtResultado.Refresh()
             ' The reply shape is
             ' {"pedidosids":[{cod_empresa,id_pedido,codigo_vendedor,items:[{id_item}]}]}, with
             ' id_pedido being the device's order id.

@@ -28,7 +28,7 @@ Public Class RecebimentoTeste
         Assert.Equal(2.5D, CDec(Sql("select AN140_QTDE from MC140_ITEMPREVENDA where AN140_PEDIDO = 42 and AC140_PRODUTO = '1001'")))
         Assert.Equal(3L, CLng(Sql("select count(*) from MC140_ITEMPREVENDA")))
         Assert.Equal("Pedido numero: 42 Recebido com 2 itens." & vbCrLf & "Pedido numero: 43 Recebido com 1 itens." & vbCrLf & "Pedidos Recebidos com Sucesso!",
-                     MyProject.Forms.FrmPrincipal.txtResuldado.Text)
+                     MyProject.Forms.FrmPrincipal.txtResultado.Text)
 
         ' The service returns them no more: nothing is written, and the history is still saved.
         Recebe()
