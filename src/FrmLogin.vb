@@ -107,10 +107,10 @@ Public Class FrmLogin
         'Cria tabela usuario_ws
         cmd = New FirebirdSql.Data.FirebirdClient.FbCommand("select count(rdb$relation_name) CONTADOR from rdb$relations where rdb$relation_name ='MOBILE_TBL_USUARIO_WS'", fb)
 
-        Dim dr_MBsg As FirebirdSql.Data.FirebirdClient.FbDataReader = cmd.ExecuteReader
-        dr_MBsg.Read()
+        Dim dr_usuario As FirebirdSql.Data.FirebirdClient.FbDataReader = cmd.ExecuteReader
+        dr_usuario.Read()
 
-        If dr_MBsg("CONTADOR") = 0 Then
+        If dr_usuario("CONTADOR") = 0 Then
             cmd = New FirebirdSql.Data.FirebirdClient.FbCommand(scripts.CRT_TBL_USUARIO_WS, fb)
             cmd.ExecuteNonQuery()
         End If

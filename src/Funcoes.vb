@@ -391,7 +391,7 @@ Module Funcoes
         Dim prodDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
         Dim ContadorLote As Integer = 0
-        Dim falaclientes As String = frmprincipal.txtStatusEnvio.Text
+        Dim falaprodutos As String = frmprincipal.txtStatusEnvio.Text
         Dim retorno As Integer = 0
 
         conn.Open()
@@ -426,7 +426,7 @@ Module Funcoes
 
                 'envia via web service 1000 produtos do lote
                 EnviaProdutos(Empresa, enderecows, Json)
-                frmprincipal.txtStatusEnvio.Text = falaclientes & CStr(Contador) + " Enviados "
+                frmprincipal.txtStatusEnvio.Text = falaprodutos & CStr(Contador) + " Enviados "
                 frmprincipal.txtStatusEnvio.Refresh()
                 'zera o cointador de lote para continuar a carga
                 ContadorLote = 0
@@ -443,11 +443,11 @@ Module Funcoes
 
             'envia via web service os produtos restantes do lote
             EnviaProdutos(Empresa, enderecows, Json)
-            frmprincipal.txtStatusEnvio.Text = falaclientes & CStr(Contador) + " Enviados "
+            frmprincipal.txtStatusEnvio.Text = falaprodutos & CStr(Contador) + " Enviados "
             frmprincipal.txtStatusEnvio.Refresh()
         End If
         If retorno = 0 Then
-            frmprincipal.txtStatusEnvio.Text = falaclientes & CStr(Contador) + " Enviados "
+            frmprincipal.txtStatusEnvio.Text = falaprodutos & CStr(Contador) + " Enviados "
             frmprincipal.txtStatusEnvio.Refresh()
         End If
         Return "ok"
@@ -485,7 +485,7 @@ Module Funcoes
         Dim prodDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
         Dim ContadorLote As Integer = 0
-        Dim falaclientes As String = frmprincipal.txtStatusEnvio.Text
+        Dim falaprodutos As String = frmprincipal.txtStatusEnvio.Text
         Dim retorno As Integer = 0
 
         conn.Open()
@@ -521,7 +521,7 @@ Module Funcoes
 
                 'envia via web service 1000 produtos do lote
                 EnviaProdutos(Empresa, enderecows, Json)
-                frmprincipal.txtStatusEnvio.Text = falaclientes & CStr(Contador) + " Enviados "
+                frmprincipal.txtStatusEnvio.Text = falaprodutos & CStr(Contador) + " Enviados "
                 frmprincipal.txtStatusEnvio.Refresh()
                 'zera o cointador de lote para continuar a carga
                 ContadorLote = 0
@@ -538,11 +538,11 @@ Module Funcoes
 
             'envia via web service os produtos restantes do lote
             EnviaProdutos(Empresa, enderecows, Json)
-            frmprincipal.txtStatusEnvio.Text = falaclientes & CStr(Contador) + " Enviados "
+            frmprincipal.txtStatusEnvio.Text = falaprodutos & CStr(Contador) + " Enviados "
             frmprincipal.txtStatusEnvio.Refresh()
         End If
         If retorno = 0 Then
-            frmprincipal.txtStatusEnvio.Text = falaclientes & CStr(Contador) + " Enviados "
+            frmprincipal.txtStatusEnvio.Text = falaprodutos & CStr(Contador) + " Enviados "
             frmprincipal.txtStatusEnvio.Refresh()
         End If
         Return "ok"
@@ -1025,19 +1025,19 @@ Module Funcoes
                     BaixarEst = "N"
                 End Try
 
-                Dim sqlTipoMobile As String = " SELECT MC01ROTA from MC01CLIENTE WHERE MC01CODIGO = @cliente"
-                cn = New FbCommand(sqlTipoMobile, conn, tr)
+                Dim sqlRota As String = " SELECT MC01ROTA from MC01CLIENTE WHERE MC01CODIGO = @cliente"
+                cn = New FbCommand(sqlRota, conn, tr)
                 cn.Parameters.AddWithValue("@cliente", listapedidos.pedidos(j).cli)
-                ' tv starts as "N" but becomes "" when the customer has no row or the read fails.
-                Dim tv As String = "N"
+                ' rota starts as "N" but becomes "" when the customer has no row or the read fails.
+                Dim rota As String = "N"
                 Try
                     Dim dr As FbDataReader = cn.ExecuteReader()
                     dr.Read()
                     ' The customer's route code is what gets stored in AC130_PLACA for this order.
-                    tv = dr("MC01ROTA")
+                    rota = dr("MC01ROTA")
                     dr.Close()
                 Catch ex As Exception
-                    tv = ""
+                    rota = ""
                 End Try
                 Dim sqlInsert As String = "INSERT INTO MC130_PREVENDA(AN130_PEDIDO," &
                     "AD130_EMISSAO,AN130_CLIENTE,AN130_VENDEDOR,AC130_FRPGTO,AC130_TIPOPEDIDO," &
@@ -1055,7 +1055,7 @@ Module Funcoes
                 ' parameter.
                 cn.Parameters.AddWithValue("@frpgto", listapedidos.pedidos(j).fmr & "")
                 cn.Parameters.AddWithValue("@baixarest", BaixarEst)
-                cn.Parameters.AddWithValue("@placa", tv)
+                cn.Parameters.AddWithValue("@placa", rota)
                 ' The origin marks the order as mobile and carries its device id. Order 57 is stored
                 ' as "MB:57".
                 cn.Parameters.AddWithValue("@origem", "MB:" & listapedidos.pedidos(j).id_ped)
