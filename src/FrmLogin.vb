@@ -148,7 +148,6 @@ Public Class FrmLogin
         Dim _httpRequest As System.Net.HttpWebRequest
         Dim _httpResponse As System.Net.WebResponse
 
-        _httpRequest = System.Net.WebRequest.CreateHttp(enderecows)
         Dim str As String = "usuario=" & System.Net.WebUtility.UrlEncode(Empresa.Usuario)
         str = str & "&senha=" & System.Net.WebUtility.UrlEncode(Empresa.Senha)
         str = str & "&funcao=consulta_usuario"

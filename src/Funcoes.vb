@@ -31,7 +31,6 @@ Module Funcoes
 
     Public Function BuscaVersaoClientes(ByRef Versao As String, ByRef DataVersao As String, Empresa As EmpresaClass, enderecows As String)
         Dim dataPost As String
-        Dim data_version As Integer
         Dim postData As String
         dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
         dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
@@ -82,8 +81,6 @@ Module Funcoes
             MessageBox.Show("Carga de Clientes nao Localizada, Favor realizar uma CARGA COMPLETA ", "MC Integração Venda Facil", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End If
-        Dim dt As New DataTable
-        dt = ds1.Tables("versao_clientes")
         ' If the reply has several rows, the values from the last row are the ones kept.
         For Each row As DataRow In ds1.Tables(0).Rows
             ' Versao and the date are handed back through ByRef. The date becomes the lower bound
@@ -108,8 +105,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
-        Dim idSync As String = ""
         Dim gListaCliente As New List(Of Dictionary(Of String, Object))
         Dim cliDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
@@ -190,8 +185,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
-        Dim idSync As String = ""
         Dim gListaCliente As New List(Of Dictionary(Of String, Object))
         Dim cliDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
@@ -268,8 +261,6 @@ Module Funcoes
     Public Function EnviaClientes(Empresa As EmpresaClass, enderecows As String, Json As String) As Boolean
         Dim Sretorno As String
         Dim dataPost As String
-        Dim data_version As Integer
-        Dim postData As String
         dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
         dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         dataPost = dataPost & "&cod_empresa=" & Empresa.Codigo
@@ -327,9 +318,7 @@ Module Funcoes
     End Function
 
     Public Function BuscaVersaoProdutos(ByRef Versao As String, ByRef DataVersao As String, Empresa As EmpresaClass, enderecows As String)
-        Dim Sretorno As String
         Dim dataPost As String
-        Dim data_version As Integer
         Dim postData As String
         dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
         dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
@@ -366,17 +355,12 @@ Module Funcoes
         Return GeraVersaoProdutos(postData, Versao, DataVersao)
     End Function
     Public Function GeraProdutos(conFB As String, Dataversao As String, CargaCompleta As Boolean, Empresa As EmpresaClass, enderecows As String) As String
-        Dim EnviaSaldo As Boolean = False
         Dim sql As String = "Select " & Empresa.Codigo & " as emp,AC03CODI pro, AC03UN un,AC03GRUPO grup,AC03DESC desc,AC03REF REF,AN03PRC1 prc,AN03SLAM sald,AC03SBG sgru,  AN03_PRECO2 preata,AN03PRC2 preprom,AN03_QT_ATACADO qtdata,LPad(extract(year from AD03DTVE),4,'0') ||'-'||LPad(extract(month from AD03DTVE),2,'0') ||'-'||LPad(extract(day from AD03DTVE),2,'0') uvend," & _
                             "AN03CTCO crep,LPad(extract(year from AD03DTCO),4,'0') ||'-'||LPad(extract(month from AD03DTCO),2,'0') ||'-'||LPad(extract(day from AD03DTCO),2,'0') ucomp,AN03QUC qtduco,MC02NOME nforn, AC03CLAS clas,AC03_MARCA marc,AC03LTSN libe,AC03END en,AC03CBR cbar,AC03RFAB rfab " & _
                             "From MC03PRO left join mc02fornec On mc02fornec.mc02codigo = TRIM(mc03pro.ac03cfab)"
         If CargaCompleta = False Then
             sql = sql & " WHERE "
-        End If
-
-        If CargaCompleta = False Then
             sql = sql & "AD03DTAP >= @dataversao1 OR AD03DTVE >= @dataversao2 OR AD03DTCO >= @dataversao3"
-            EnviaSaldo = True
         End If
 
 
@@ -385,8 +369,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
-        Dim idSync As String = ""
         Dim gListaProduto As New List(Of Dictionary(Of String, Object))
         Dim prodDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
@@ -453,7 +435,6 @@ Module Funcoes
         Return "ok"
     End Function
     Public Function GeraProdutos2(conFB As String, Dataversao As String, CargaCompleta As Boolean, Empresa As EmpresaClass, enderecows As String) As String
-        Dim EnviaSaldo As Boolean = False
         ' The company code is injected as a literal column, so every row carries it as emp. Dates
         ' are built as year-month-day, padded to 4, 2 and 2 digits (month 3 becomes 03). This
         ' keeps the text independent of the workstation's locale.
@@ -465,12 +446,8 @@ Module Funcoes
         ' The WHERE keyword and the filter text below are added only for an incremental load.
         If CargaCompleta = False Then
             sql = sql & " WHERE "
-        End If
-
-        If CargaCompleta = False Then
             ' A product is resent if any one of the three dates is on or after the version date.
             sql = sql & "AD03DTAP >= @dataversao1 OR AD03DTVE >= @dataversao2 OR AD03DTCO >= @dataversao3"
-            EnviaSaldo = True
         End If
 
 
@@ -479,8 +456,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
-        Dim idSync As String = ""
         Dim gListaProduto As New List(Of Dictionary(Of String, Object))
         Dim prodDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
@@ -555,8 +530,6 @@ Module Funcoes
             Return False
         End If
         Dim ds1 As DataSet = JsonConvert.DeserializeObject(Of DataSet)(jsonVersaoProdutos)
-        Dim dt As New DataTable
-        dt = ds1.Tables("versao_produtos")
         ' Same as for customers: the last row of the first table supplies the version and date.
         For Each row As DataRow In ds1.Tables(0).Rows
             Versao = row!id_versao.ToString()
@@ -569,8 +542,6 @@ Module Funcoes
     Public Function EnviaProdutos(Empresa As EmpresaClass, enderecows As String, Json As String) As Boolean
         Dim Sretorno As String
         Dim dataPost As String
-        Dim data_version As Integer
-        Dim postData As String
         dataPost = "usuario=" & WebUtility.UrlEncode(Empresa.Usuario)
         dataPost = dataPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         dataPost = dataPost & "&funcao=cadastra_produtos2"
@@ -617,7 +588,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
         Dim gListaUnidade As New List(Of Dictionary(Of String, Object))
         Dim uniDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
@@ -662,7 +632,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
         Dim gListaGrupo As New List(Of Dictionary(Of String, Object))
         Dim gruDict As Dictionary(Of String, Object)
         Dim Contador As Integer
@@ -703,7 +672,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
         Dim gListaGrupo As New List(Of Dictionary(Of String, Object))
         Dim gruDict As Dictionary(Of String, Object)
         Dim Contador As Integer
@@ -745,7 +713,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
         Dim gListaCondicoes As New List(Of Dictionary(Of String, Object))
         Dim conDict As Dictionary(Of String, Object)
         Dim Contador As Integer
@@ -789,7 +756,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
         Dim gListaCondicoes As New List(Of Dictionary(Of String, Object))
         Dim conDict As Dictionary(Of String, Object)
         Dim Contador As Integer
@@ -829,7 +795,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
         Dim gListaCondicoes As New List(Of Dictionary(Of String, Object))
         Dim conDict As Dictionary(Of String, Object)
         Dim Contador As Integer
@@ -868,7 +833,6 @@ Module Funcoes
         Dim table As New DataTable
         Dim Json As String
         Dim serializer As New JavaScriptSerializer()
-        Dim sJSON As String
         Dim gListaVendedor As New List(Of Dictionary(Of String, Object))
         Dim venDict As Dictionary(Of String, Object)
         Dim Contador As Integer = 0
@@ -1125,8 +1089,6 @@ Module Funcoes
 
         Dim byteArray As Byte() = Encoding.UTF8.GetBytes(metodoPost)
 
-        req = WebRequest.CreateHttp(Empresa.EnderecoWS)
-
         req.Method = "POST"
 
         req.ContentType = "application/x-www-form-urlencoded"
@@ -1189,8 +1151,6 @@ Module Funcoes
         metodoPost = metodoPost & "&senha=" & WebUtility.UrlEncode(Empresa.Senha)
         metodoPost = metodoPost & "&cod_empresa=" & Empresa.Codigo
         metodoPost = metodoPost & "&funcao=consulta_usuario"
-
-        req = WebRequest.CreateHttp(Empresa.EnderecoWS)
 
         req.Method = "POST"
 
