@@ -59,7 +59,7 @@ Public Class FrmLogin
             Empresa.Codigo = dr("COD_EMPRESA")
             Empresa.Usuario = dr("USUARIO")
             Dim bytes = Encoding.UTF8.GetBytes(dr("SENHA"))
-            Empresa.Senha = Convert.ToBase64String(bytes).ToString
+            Empresa.Senha = Convert.ToBase64String(bytes)
             Empresa.EnderecoWS = enderecows
             txtsenha.Text = "*******"
             txtUsuario.Text = Empresa.Usuario
@@ -140,7 +140,7 @@ Public Class FrmLogin
         End If
         If txtsenha.Text <> "*******" Then
             Dim bytes = System.Text.Encoding.UTF8.GetBytes(txtsenha.Text)
-            Empresa.Senha = Convert.ToBase64String(bytes).ToString
+            Empresa.Senha = Convert.ToBase64String(bytes)
         End If
         Empresa.Usuario = txtUsuario.Text
         Empresa.EnderecoWS = enderecows
@@ -188,7 +188,7 @@ Public Class FrmLogin
                 Empresa.Usuario = usuario.lo
                 Empresa.TipoUsuario = usuario.tpu
                 Dim bytes = System.Text.Encoding.UTF8.GetBytes(usuario.se)
-                Empresa.Senha = Convert.ToBase64String(bytes).ToString
+                Empresa.Senha = Convert.ToBase64String(bytes)
                 cmd_local = New FirebirdSql.Data.FirebirdClient.FbCommand(strsql, cn_local)
                 cmd_local.Parameters.AddWithValue("@COD_EMPRESA", usuario.cde)
                 cmd_local.Parameters.AddWithValue("@USUARIO", usuario.lo)

@@ -135,7 +135,7 @@ Module Funcoes
                 TemClientes = True
                 ' The payload shape is {"cliente":[{column:value,...},...]}, built by hand around
                 ' the serialized list.
-                Json = "{" & Chr(34) & "cliente" & Chr(34) & ":" & serializer.Serialize(gListaCliente) & "}"
+                Json = "{" & ControlChars.Quote & "cliente" & ControlChars.Quote & ":" & serializer.Serialize(gListaCliente) & "}"
 
                 SalvaLog("geraClientes.txt", Json, sql)
 
@@ -152,7 +152,7 @@ Module Funcoes
         If gListaCliente.Count > 0 Then
             'se ainda tem clientes no lote e ja terminou o for joga no ultimo lote as pendentes
             TemClientes = True
-            Json = "{" & Chr(34) & "cliente" & Chr(34) & ":" & serializer.Serialize(gListaCliente) & "}"
+            Json = "{" & ControlChars.Quote & "cliente" & ControlChars.Quote & ":" & serializer.Serialize(gListaCliente) & "}"
 
             SalvaLog("geraClientes.txt", Json, sql)
 
@@ -221,7 +221,7 @@ Module Funcoes
             ' and then 500 sent after the loop.
             If ContadorLote = 1000 Then
                 TemClientes = True
-                Json = "{" & Chr(34) & "cliente" & Chr(34) & ":" & serializer.Serialize(gListaCliente) & "}"
+                Json = "{" & ControlChars.Quote & "cliente" & ControlChars.Quote & ":" & serializer.Serialize(gListaCliente) & "}"
 
                 SalvaLog("geraClientes.txt", Json, sql)
 
@@ -242,7 +242,7 @@ Module Funcoes
         If gListaCliente.Count > 0 Then
             'se ainda tem clientes no lote e ja terminou o for joga no ultimo lote as pendentes
             TemClientes = True
-            Json = "{" & Chr(34) & "cliente" & Chr(34) & ":" & serializer.Serialize(gListaCliente) & "}"
+            Json = "{" & ControlChars.Quote & "cliente" & ControlChars.Quote & ":" & serializer.Serialize(gListaCliente) & "}"
 
             SalvaLog("geraClientes.txt", Json, sql)
 
@@ -395,14 +395,14 @@ Module Funcoes
             For Each col As DataColumn In table.Columns
                 ' Same stripping as the newer product routine: quotes and '%' removed, '&' turned
                 ' into 'e'.
-                prodDict.Add(col.ColumnName, row(col).ToString().Replace("'", "").ToString().Replace("%", "").ToString().Replace("&", "e"))
+                prodDict.Add(col.ColumnName, row(col).ToString().Replace("'", "").Replace("%", "").Replace("&", "e"))
             Next
             Contador = Contador + 1
             ContadorLote = ContadorLote + 1
             gListaProduto.Add(prodDict)
             If ContadorLote = 1000 Then
 
-                Json = "{" & Chr(34) & "produtos" & Chr(34) & ":" & serializer.Serialize(gListaProduto) & "}"
+                Json = "{" & ControlChars.Quote & "produtos" & ControlChars.Quote & ":" & serializer.Serialize(gListaProduto) & "}"
 
                 SalvaLog("geraProdutos.txt", Json, sql)
 
@@ -419,7 +419,7 @@ Module Funcoes
         If gListaProduto.Count > 0 Then
             'se ainda tem produtos no lote e ja terminou o for joga no ultimo lote as pendentes
 
-            Json = "{" & Chr(34) & "produtos" & Chr(34) & ":" & serializer.Serialize(gListaProduto) & "}"
+            Json = "{" & ControlChars.Quote & "produtos" & ControlChars.Quote & ":" & serializer.Serialize(gListaProduto) & "}"
 
             SalvaLog("geraProdutos.txt", Json, sql)
 
@@ -483,14 +483,14 @@ Module Funcoes
             For Each col As DataColumn In table.Columns
                 ' '%' is removed and '&' becomes 'e'. For example "A&B 10%" is sent as "AeB 10".
                 ' Single quotes are removed as well.
-                prodDict.Add(col.ColumnName, row(col).ToString().Replace("'", "").ToString().Replace("%", "").ToString().Replace("&", "e"))
+                prodDict.Add(col.ColumnName, row(col).ToString().Replace("'", "").Replace("%", "").Replace("&", "e"))
             Next
             Contador = Contador + 1
             ContadorLote = ContadorLote + 1
             gListaProduto.Add(prodDict)
             If ContadorLote = 1000 Then
 
-                Json = "{" & Chr(34) & "produtos" & Chr(34) & ":" & serializer.Serialize(gListaProduto) & "}"
+                Json = "{" & ControlChars.Quote & "produtos" & ControlChars.Quote & ":" & serializer.Serialize(gListaProduto) & "}"
 
                 SalvaLog("geraProdutos.txt", Json, sql)
 
@@ -507,7 +507,7 @@ Module Funcoes
         If gListaProduto.Count > 0 Then
             'se ainda tem produtos no lote e ja terminou o for joga no ultimo lote as pendentes
 
-            Json = "{" & Chr(34) & "produtos" & Chr(34) & ":" & serializer.Serialize(gListaProduto) & "}"
+            Json = "{" & ControlChars.Quote & "produtos" & ControlChars.Quote & ":" & serializer.Serialize(gListaProduto) & "}"
 
             SalvaLog("geraProdutos.txt", Json, sql)
 
@@ -617,7 +617,7 @@ Module Funcoes
         ' Units, groups, subgroups, payment terms, invoices, routes and reps go out as one JSON
         ' string returned to the caller. They are not batched, and values are passed raw without
         ' character stripping.
-        Json = "{" & Chr(34) & "unidade" & Chr(34) & ":" & serializer.Serialize(gListaUnidade) & "}"
+        Json = "{" & ControlChars.Quote & "unidade" & ControlChars.Quote & ":" & serializer.Serialize(gListaUnidade) & "}"
 
         SalvaLog("geraUnidades.txt", Json, sql)
         Return Json
@@ -656,7 +656,7 @@ Module Funcoes
 
         Next
         frmprincipal.txtStatusEnvio.Text = frmprincipal.txtStatusEnvio.Text & CStr(Contador) + " Enviadas "
-        Json = "{" & Chr(34) & "grupo" & Chr(34) & ":" & serializer.Serialize(gListaGrupo) & "}"
+        Json = "{" & ControlChars.Quote & "grupo" & ControlChars.Quote & ":" & serializer.Serialize(gListaGrupo) & "}"
 
         SalvaLog("geraGrupos.txt", Json, sql)
 
@@ -696,7 +696,7 @@ Module Funcoes
 
         Next
         frmprincipal.txtStatusEnvio.Text = frmprincipal.txtStatusEnvio.Text & CStr(Contador) + " Enviadas "
-        Json = "{" & Chr(34) & "subgrupo" & Chr(34) & ":" & serializer.Serialize(gListaGrupo) & "}"
+        Json = "{" & ControlChars.Quote & "subgrupo" & ControlChars.Quote & ":" & serializer.Serialize(gListaGrupo) & "}"
 
         SalvaLog("geraSubGrupos.txt", Json, sql)
 
@@ -735,7 +735,7 @@ Module Funcoes
         Next
         frmprincipal.txtStatusEnvio.Text = frmprincipal.txtStatusEnvio.Text & CStr(Contador) + " Enviadas "
 
-        Json = "{" & Chr(34) & "formas_pagamento" & Chr(34) & ":" & serializer.Serialize(gListaCondicoes) & "}"
+        Json = "{" & ControlChars.Quote & "formas_pagamento" & ControlChars.Quote & ":" & serializer.Serialize(gListaCondicoes) & "}"
 
         SalvaLog("geraCondicoes.txt", Json, sql)
 
@@ -779,7 +779,7 @@ Module Funcoes
             gListaCondicoes.Add(conDict)
         Next
         frmprincipal.txtStatusEnvio.Text = frmprincipal.txtStatusEnvio.Text & CStr(Contador) + " Enviadas "
-        Json = "{" & Chr(34) & "duplicatas" & Chr(34) & ":" & serializer.Serialize(gListaCondicoes) & "}"
+        Json = "{" & ControlChars.Quote & "duplicatas" & ControlChars.Quote & ":" & serializer.Serialize(gListaCondicoes) & "}"
 
         SalvaLog("geraDuplicatas.txt", Json, sql)
 
@@ -816,7 +816,7 @@ Module Funcoes
             gListaCondicoes.Add(conDict)
         Next
         frmprincipal.txtStatusEnvio.Text = frmprincipal.txtStatusEnvio.Text & CStr(Contador) + " Enviadas "
-        Json = "{" & Chr(34) & "rotas" & Chr(34) & ":" & serializer.Serialize(gListaCondicoes) & "}"
+        Json = "{" & ControlChars.Quote & "rotas" & ControlChars.Quote & ":" & serializer.Serialize(gListaCondicoes) & "}"
 
         SalvaLog("geraRotas.txt", Json, sql)
 
@@ -858,7 +858,7 @@ Module Funcoes
         Next
         frmprincipal.txtStatusEnvio.Text = frmprincipal.txtStatusEnvio.Text & CStr(Contador) + " Enviadas "
 
-        Json = "{" & Chr(34) & "vendedores" & Chr(34) & ":" & serializer.Serialize(gListaVendedor) & "}"
+        Json = "{" & ControlChars.Quote & "vendedores" & ControlChars.Quote & ":" & serializer.Serialize(gListaVendedor) & "}"
 
         SalvaLog("geraVendedores.txt", Json, sql)
 
@@ -1044,8 +1044,8 @@ Module Funcoes
                     cn.Parameters.AddWithValue("@produto", listapedidos.pedidos(j).itens(i).id_prod & "")
                     ' A comma decimal is turned into a dot and parsed with the invariant culture, so
                     ' "2,5" and "2.5" both become 2.5.
-                    cn.Parameters.AddWithValue("@qtde", Decimal.Parse(listapedidos.pedidos(j).itens(i).qtd.ToString().Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
-                    cn.Parameters.AddWithValue("@valor", Decimal.Parse(listapedidos.pedidos(j).itens(i).vun.ToString().Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
+                    cn.Parameters.AddWithValue("@qtde", Decimal.Parse(listapedidos.pedidos(j).itens(i).qtd.Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
+                    cn.Parameters.AddWithValue("@valor", Decimal.Parse(listapedidos.pedidos(j).itens(i).vun.Replace(",", "."), NumberStyles.Float, CultureInfo.InvariantCulture))
                     cn.ExecuteNonQuery()
                 Next
                 'coloca as informaçoes no objeto  para gerar o json
@@ -1066,7 +1066,7 @@ Module Funcoes
             ' The reply shape is
             ' {"pedidosids":[{cod_empresa,id_pedido,codigo_vendedor,items:[{id_item}]}]}, with
             ' id_pedido being the device's order id.
-            Dim retorno = "{" & Chr(34) & "pedidosids" & Chr(34) & ":" & serializer.Serialize(listaIDSPedidos) & "}"
+            Dim retorno = "{" & ControlChars.Quote & "pedidosids" & ControlChars.Quote & ":" & serializer.Serialize(listaIDSPedidos) & "}"
             SalvaLog("atualizaPedidos.txt", retorno, "")
             Return retorno
         End Using
